@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="confirmdeletepasswordlist.aspx.vb" Inherits="passwords_shared_confirmdeletepasswordlist" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="confirmdeletepasswordlist.aspx.vb" Inherits="passwords_shared_confirmdeletepasswordlist" ViewStateEncryptionMode="Always" %>
 
 <!DOCTYPE html>
 
