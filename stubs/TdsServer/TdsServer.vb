@@ -23,7 +23,8 @@ Module TdsServer
             Do
                 header = input.ReadBytes(8)
                 If header.Length < 8 Then Exit Sub
-                message.Write(input.ReadBytes(header(2) * 256 + header(3) - 8), 0, header(2) * 256 + header(3) - 8)
+                Dim data As Byte() = input.ReadBytes(header(2) * 256 + header(3) - 8)
+                message.Write(data, 0, data.Length)
             Loop Until (header(1) And 1) = 1
             message.Position = 0
             Dim answer As New BinaryWriter(New MemoryStream())
