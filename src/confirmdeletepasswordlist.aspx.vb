@@ -69,7 +69,7 @@ Public Class passwords_shared_confirmdeletepasswordlist
 
             SQLConnection.Open()
 
-            Dim command As SqlCommand = New SqlCommand(sSQL, SQLConnection)
+            Dim command As SqlCommand
 
             sSQL = "SELECT PasswordLists.PasswordList, PasswordLists.Description, PasswordLists.TreePath, PasswordLists.ImageFileName, SiteLocations.SiteLocation "
             sSQL &= "FROM [PasswordLists] "
@@ -155,7 +155,7 @@ Public Class passwords_shared_confirmdeletepasswordlist
             ' Setting top.document navigates the outermost window, so a page hosted in a frame or
             ' dialog replaces the whole page.
             Dim strScript As String = "top.document.location.href = '/';"
-            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", strScript.ToString(), True)
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", strScript, True)
         End If
 
     End Sub
@@ -166,7 +166,7 @@ Public Class passwords_shared_confirmdeletepasswordlist
             Response.Redirect("/admin/passwords")    ' Refresh the current Admin Passwords page
         Else
             Dim strScript As String = "top.document.location.href = '/';"
-            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", strScript.ToString(), True)
+            System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", strScript, True)
         End If
 
     End Sub
