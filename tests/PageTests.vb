@@ -1,4 +1,4 @@
-' The page's jobs, through the host that ./test starts.
+' Opening, agreeing, deleting and cancelling on the page, through the host that ./test starts.
 Public Class PageTests
 
     ' A browser: keeps the session cookie, follows redirects, posts the form back as __doPostBack does.
